@@ -1,7 +1,7 @@
 Imports System.Windows.Controls
 Imports System.Windows
-Imports ISH
-Imports ISH.Wpf.Controls
+Imports TORTERIO
+Imports TORTERIO.Wpf.Controls
 
 Public Class DocView
     Private m_TicketID As Integer

@@ -1,12 +1,12 @@
-Imports ISH
-Imports ISH.XMLStructure
+Imports TORTERIO
+Imports TORTERIO.XMLStructure
 
 Public Class NewTicket
 
     Private m_TypeID As Guid
-    Private m_ds As ISHDataSource
+    Private m_ds As TORTERIODataSource
 
-    Public Sub New(ByVal ds As ISHDataSource, ByVal TypeID As Guid)
+    Public Sub New(ByVal ds As TORTERIODataSource, ByVal TypeID As Guid)
 
         ' Dieser Aufruf ist erforderlich.
         InitializeComponent()
@@ -25,7 +25,7 @@ Public Class NewTicket
     Private Sub NewTicket_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Dim ticketingUri As String = PropertyService.Get("RKVView.Web.TicketingUri")
         If ticketingUri <> String.Empty Then
-            Me.browser.Source = New Uri(String.Format("{0}?action=newticket&typeuid={1}&uid={2}", ticketingUri, m_TypeID.ToString(), LROOESecurityProvider.CurrentUser.ID))
+            Me.browser.Source = New Uri(String.Format("{0}?action=newticket&typeuid={1}&uid={2}", ticketingUri, m_TypeID.ToString(), DRARALIOSecurityProvider.CurrentUser.ID))
         Else
             'No Ticketingweb Uri in Properties Found
             RaiseEvent Close(-1)

@@ -1,8 +1,8 @@
 Imports System.Globalization
 Imports System.Windows.Data
 Imports System.Xml.Linq
-Imports ISH.BLL
-Imports ISH.XMLStructure
+Imports TORTERIO.BLL
+Imports TORTERIO.XMLStructure
 
 Public Class XElementConverter
     Implements IValueConverter
