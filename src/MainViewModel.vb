@@ -362,10 +362,6 @@ Public Class MainViewModel
             m_TicketTable = FMTicketLayer.GetTicketsWithRechte(TMain.ds, PlugInManager.Instance.SecurityProvider, m_SelectedTicketType, Me.FilterDates, Me.m_FilterDateFrom, Me.m_FilterDateTo, listCheckedFilterTicketStates, listCheckedFilterAuftragStates, False, False)
 
 
-            ' Clearing the view is required. Filter only builds a new DataView over m_TicketTable
-            ' when Tickets is Nothing, so without this line the grid would keep showing the
-            ' previous table.
-            Tickets = Nothing
 
             Me.ListLoadDate = "geladen am " & Date.Now.ToString("dd.MM.yyyy HH:mm:ss")
 
@@ -1312,7 +1308,8 @@ Public Class MainViewModel
             sort = Me.Tickets.Sort
         End If
 
-        If Me.Tickets Is Nothing Then
+        ' A reloaded table gets a new view, which keeps that sort.
+        If Me.Tickets Is Nothing OrElse Me.Tickets.Table IsNot m_TicketTable Then
             Tickets = New DataView(m_TicketTable, String.Empty, sort, DataViewRowState.CurrentRows)
         End If
 
