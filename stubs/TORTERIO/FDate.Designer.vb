@@ -1,3 +1,4 @@
+' Stand-in for the host program's date-range dialog (TORTERIO.PlugInLib.FDate): its designer part.
 Namespace PlugInLib
     <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Class FDate

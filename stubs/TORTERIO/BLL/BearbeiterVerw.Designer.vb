@@ -1,3 +1,4 @@
+' Stand-in for the host program's processor dialog (TORTERIO.BLL.BearbeiterVerw): its designer part.
 Namespace BLL
     <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Class BearbeiterVerw
