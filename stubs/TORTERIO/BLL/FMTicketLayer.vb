@@ -188,6 +188,7 @@ Namespace BLL
                 row(column) = New Guid(row("TYPE_UID").ToString)
             Next
             column.SetOrdinal(dt.Columns("TYPE_UID").Ordinal)
+            dt.Constraints.Clear()
             dt.Columns.Remove("TYPE_UID")
             column.ColumnName = "TYPE_UID"
             dt.AcceptChanges()
