@@ -38,14 +38,21 @@ INSERT INTO BEARBEITER (PNR, NAME) VALUES ('2001', 'Berta Bearbeiter'), ('2002',
 INSERT INTO PROPERTY (NAME, VALUE) VALUES ('RKVView.Web.TicketingUri', 'http://localhost:8080/ticketing');
 INSERT INTO WEBCONFIG (NAME, VALUE) VALUES ('RKVView_URL', 'http://localhost:8080/');
 INSERT INTO DATA_SETTING (PLUGIN, KEYNAME, APPSPACE_UID, TYPE_UID, VALUE) VALUES ('Ticketverwaltung', 'RKVVIEW_NEW_TICKET', NULL, NULL, 'enabled');
-INSERT INTO TICKETTYPE (TYPE_UID, NAME, APPSPACE_UID, IsDefault) VALUES
-  ('5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c01', 'Schadensmeldung', '9c4e2b10-3f5a-4d7e-8b21-6a0f1e2d3c01', 1),
-  ('5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c02', 'Reinigung', '9c4e2b10-3f5a-4d7e-8b21-6a0f1e2d3c01', 0);
+INSERT INTO TICKETTYPE (TYPE_UID, NAME, APPSPACE_UID, IsDefault, CreateProcedure) VALUES
+  ('5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c01', 'Schadensmeldung', '9c4e2b10-3f5a-4d7e-8b21-6a0f1e2d3c01', 1, NULL),
+  ('5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c02', 'Reinigung', '9c4e2b10-3f5a-4d7e-8b21-6a0f1e2d3c01', 0, 'CreateAuftragReinigung');
+-- Fills the order reserved for a Reinigung ticket from the ticket: its title and its description.
+INSERT INTO DB_PROCEDURE (NAME, SQL) VALUES ('CreateAuftragReinigung',
+  'UPDATE AUFTRAG SET Kurztitel=y.NAME || '' '' || t.ID, Bemerkung=substr(t.Ticket, instr(t.Ticket, ''<beschr>'') + 8, instr(t.Ticket, ''</beschr>'') - instr(t.Ticket, ''<beschr>'') - 8)
+   FROM TICKET t JOIN TICKETTYPE y ON y.TYPE_UID=t.TYPE_UID WHERE AUFTRAG.ID=@AuftragID AND t.ID=@TicketID');
 INSERT INTO TICKETTYPE_RIGHT (TYPE_UID, USER_ID) SELECT TYPE_UID, ID FROM TICKETTYPE, SEC_USER;
 INSERT INTO TICKETTYPE_COLUMN (TYPE_UID, SORT, "Column") SELECT '5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c02', SORT,
-  '<ctl:DataGridTemplateColumn xmlns="http://schemas.microsoft.com/winfx/2006/xaml/presentation" xmlns:ctl="clr-namespace:TORTERIO.Wpf.Controls;assembly=TORTERIO.Wpf.Controls" Header="' || HEADER || '" SortMemberPath="' || PATH ||
-  '"><ctl:DataGridTemplateColumn.CellTemplate><DataTemplate><TextBlock Text="{Binding ' || PATH || '}"/></DataTemplate></ctl:DataGridTemplateColumn.CellTemplate></ctl:DataGridTemplateColumn>'
-  FROM (SELECT 1 AS SORT, 'Nr.' AS HEADER, 'ID' AS PATH UNION ALL SELECT 2, 'Status', 'Status' UNION ALL SELECT 3, 'Auftragsstatus', 'Status_ext' UNION ALL SELECT 4, 'Beschreibung', 'beschr');
+  '<ctl:DataGridTemplateColumn xmlns="http://schemas.microsoft.com/winfx/2006/xaml/presentation" xmlns:ctl="clr-namespace:TORTERIO.Wpf.Controls;assembly=TORTERIO.Wpf.Controls" xmlns:local="clr-namespace:GarlaRen;assembly=GarlaRen" Header="' || HEADER || '" SortMemberPath="' || PATH ||
+  '"><ctl:DataGridTemplateColumn.CellTemplate><DataTemplate>' || CASE WHEN CONVERTED = 0 THEN '<TextBlock Text="{Binding ' || PATH || '}"/>' ELSE
+  '<TextBlock><TextBlock.Text><Binding Path="Ticket" ConverterParameter="' || PATH || '"><Binding.Converter><local:XElementConverter/></Binding.Converter></Binding></TextBlock.Text></TextBlock>' END ||
+  '</DataTemplate></ctl:DataGridTemplateColumn.CellTemplate></ctl:DataGridTemplateColumn>'
+  FROM (SELECT 1 AS SORT, 'Nr.' AS HEADER, 'ID' AS PATH, 0 AS CONVERTED UNION ALL SELECT 2, 'Status', 'Status', 0 UNION ALL SELECT 3, 'Auftragsstatus', 'Status_ext', 0 UNION ALL SELECT 4, 'Beschreibung', 'beschr', 0
+  UNION ALL SELECT 5, 'Liegenschaft', 'LiegID', 1 UNION ALL SELECT 6, 'Objekt', 'ObjID', 1 UNION ALL SELECT 7, 'Raum', 'raum', 1 UNION ALL SELECT 8, 'Dienststelle', 'oekurz', 1);
 INSERT INTO AUFTRAG_STATUS (StatusNum, StatusText, IsClosed) VALUES (0, 'Kein Auftrag', 0), (10, 'Neu', 0), (20, 'In Bearbeitung', 0), (90, 'Abgeschlossen', 1);
 INSERT INTO BEREICH (ID, NAME, AllowNewAuftrag) VALUES (1, 'Haustechnik', 1);
 INSERT INTO BEREICH_CONTEXT (CONTEXT, KEYNAME, KEYVALUE, BEREICH_ID) VALUES ('CreateATV', 'TickettypeId', '5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c01', 1);
@@ -72,8 +79,8 @@ INSERT INTO TICKET (ID, TYPE_UID, Status, AT_ID, Editable, Bearbeiter, ATV_Bearb
   (5, '5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c01', 'Auftrag erstellt', 3, 0, '2001', '2001', 2, datetime('now', 'localtime', '-41 days'), 1, datetime('now', 'localtime', '-40 days'),
    '<Ticket><LiegID>L1</LiegID><oekurz>FM</oekurz><beschr>Fenster undicht</beschr><email>archiv@example.org</email></Ticket>'),
   (6, '5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c02', 'Neu', NULL, 1, NULL, NULL, 2, datetime('now', 'localtime', '-1 days'), NULL, NULL,
-   '<Ticket><ObjID>O1</ObjID><oekurz>FM</oekurz><beschr>Glasflächen im Foyer reinigen</beschr><email>foyer@example.org</email></Ticket>'),
+   '<Ticket><LiegID>L1</LiegID><ObjID>O1</ObjID><raum>R-0101</raum><oekurz>FM</oekurz><beschr>Glasflächen im Foyer reinigen</beschr><email>foyer@example.org</email></Ticket>'),
   (7, '5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c02', 'Urgenz', NULL, 1, '2002', NULL, 2, datetime('now', 'localtime', '-8 days'), 1, datetime('now', 'localtime', '-6 days'),
-   '<Ticket><ObjID>O1</ObjID><oekurz>FM</oekurz><beschr>Teppich im Saal reinigen</beschr><email>saal@example.org</email></Ticket>');
+   '<Ticket><LiegID>L1</LiegID><ObjID>O1</ObjID><raum>R-0102</raum><oekurz>FM</oekurz><beschr>Teppich im Saal reinigen</beschr><email>saal@example.org</email></Ticket>');
 INSERT INTO DOCUMENT (ID, TICKET_ID, NAME, CONTENT) VALUES (1, 1, 'Schadensmeldung.txt', 'Wasserfleck an der Decke von Raum 0.01, etwa 30 cm breit.');
-INSERT INTO LISTENANSICHT (PLUGIN, VIEW, USER_ID, COLUMNNAME, PROPERTY, VALUE) VALUES ('Ticketverwaltung', 'Listenansicht_5a1f0c2e-7d3b-4c61-9e2a-0b8d4f6a1c01', 0, 'Status', 'Width', 140);
+INSERT INTO LISTENANSICHT (PLUGIN, VIEW, USER_ID, COLUMNNAME, PROPERTY, VALUE) VALUES ('Ticketverwaltung', 'Listenansicht', 0, 'Status', 'Width', 140);
