@@ -9,7 +9,7 @@ Namespace Wpf.Controls
     Public MustInherit Class DataGridColumn
         Inherits DataGridBoundColumn
 
-        Public Property Uid As String
+        Public Property Uid As String = String.Empty
 
         Protected MustOverride Function CreateElement(editing As Boolean) As FrameworkElement
 
