@@ -86,9 +86,11 @@ Public Class MainViewModel
     Private m_FilterDateTo As Date
     ''' <summary>
     ''' Debounce timer for FilterText. Its Elapsed event runs on a thread-pool thread because no
-    ''' SynchronizingObject is set.
+    ''' SynchronizingObject is set, so the handler runs Filter on the dispatcher of the UI thread
+    ''' that created this view model.
     ''' </summary>
     Private m_FilterTimer As System.Timers.Timer = New System.Timers.Timer(550)
+    Private m_Dispatcher As System.Windows.Threading.Dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher
 
     Private m_FilterStates As DataTable
     Private m_FilterAuftragStates As DataTable
@@ -704,7 +706,7 @@ Public Class MainViewModel
                 Me.CommandReloadTickets.Execute("")
             End If
         Catch ex As Exception
-            TORTERIO.LogHandler.LogError(GetType(MainViewModel), "Fehler beim Löschen des Tickets.", ex)
+            TORTERIO.LogHandler.ShowError(GetType(MainViewModel), "Fehler beim Löschen des Tickets.", ex)
         End Try
     End Sub
 
@@ -1164,7 +1166,7 @@ Public Class MainViewModel
 #Region "Events"
     Private Sub OnFilterTimer(ByVal sender As Object, ByVal e As ElapsedEventArgs)
         m_FilterTimer.Enabled = False
-        Filter()
+        m_Dispatcher.Invoke(New Action(AddressOf Filter))
     End Sub
 
     Private Sub OnFilterStatesChanged(ByVal sender As Object, ByVal e As DataRowChangeEventArgs)

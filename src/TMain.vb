@@ -22,6 +22,8 @@ Public Class TMain
 
     Dim m_Main As Auftrag.Core.Main
     Dim m_MainVM As MainViewModel
+
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
     
     Public Sub New()
 
@@ -39,7 +41,10 @@ Public Class TMain
         Me.BackColor = Color.White
         ContainerFormMenu.Visible = False
         ContainerForm.MinimumSize = New Size(Me.MinimumSize.Width + 10, Me.MinimumSize.Height + 30)
-        ContainerForm.Icon = Icon.FromHandle(My.Resources.PlugInIcon.GetHicon())
+        ' The form gets its own copy of the icon, so the handle GetHicon made is destroyed here.
+        Dim hIcon As IntPtr = My.Resources.PlugInIcon.GetHicon()
+        ContainerForm.Icon = DirectCast(Icon.FromHandle(hIcon).Clone(), Icon)
+        DestroyIcon(hIcon)
         Me.ResumeLayout(True)
     End Sub
     Private Sub TicketMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

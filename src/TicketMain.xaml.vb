@@ -164,7 +164,7 @@ Partial Public Class TicketMainView
         Dim vm As MainViewModel = DirectCast(DataContext, MainViewModel)
         Dim dp As DependencyObject = DirectCast(e.OriginalSource, DependencyObject)
         While (TypeOf dp IsNot DataGridCell) And dp IsNot Nothing
-            dp = VisualTreeHelper.GetParent(dp)
+            dp = If(TypeOf dp Is Visual, VisualTreeHelper.GetParent(dp), LogicalTreeHelper.GetParent(dp))
         End While
         If (TryCast(dp, DataGridCell) IsNot Nothing) Then
             If DirectCast(dp, DataGridCell).Column.Uid.ToLower() = "bearbeiter" Then
