@@ -284,7 +284,6 @@ Public Class MainViewModel
                     listTable.Add(col.ColumnName)
                 End If
             Next
-            Dim dicPDetail As Dictionary(Of Integer, XElement) = New Dictionary(Of Integer, XElement)
             For Each rowT As Object In dt.Rows
                 ' The first pass collects the union of XML element names, so every row gets the
                 ' same columns.
@@ -415,21 +414,21 @@ Public Class MainViewModel
     ''' example "0;10;". The cached strings are used by later loads.
     ''' </summary>
     Private Sub SaveFilter()
-        Dim strArr As String = ""
+        Dim strFilter As String = ""
         For Each dr As DataRow In Me.m_FilterStates.Rows
             If dr.Item("ischecked") Then
-                strArr &= dr.Item("Status").ToString.ToLower & ";"
+                strFilter &= dr.Item("Status").ToString.ToLower & ";"
             End If
         Next
-        Dim strATVArr As String = ""
+        Dim strATVFilter As String = ""
         For Each dr As DataRow In Me.m_FilterAuftragStates.Rows
             If dr.Item("ischecked") Then
-                strATVArr &= dr.Item("StatusNum").ToString & ";"
+                strATVFilter &= dr.Item("StatusNum").ToString & ";"
             End If
         Next
-        FMTicketLayer.SaveTicketFilter(TMain.ds, Me.SelectedTicketType.ToString, DRARALIOSecurityProvider.CurrentUser.ID, strArr, strATVArr)
-        Me.m_SavedFilter = strArr
-        Me.m_SavedATVFilter = strATVArr
+        FMTicketLayer.SaveTicketFilter(TMain.ds, Me.SelectedTicketType.ToString, DRARALIOSecurityProvider.CurrentUser.ID, strFilter, strATVFilter)
+        Me.m_SavedFilter = strFilter
+        Me.m_SavedATVFilter = strATVFilter
     End Sub
 
     Private Sub LoadTicketTypes()
@@ -827,18 +826,16 @@ Public Class MainViewModel
             m_AuftragEditVM.IsOpeningEdit = True
 
             Dim drA As System.Data.DataRowView = Nothing
-            Dim blAuftrag As Boolean = False
+            Dim blReserved As Boolean = False
             ' Reset so that the Closed handler deletes only documents copied during this call.
             m_CurrentAddedDocIds = Enumerable.Empty(Of Integer)
             ' Three outcomes. A linked order that is not reserved is opened as is. A reserved one
             ' reuses its reserved order row. A ticket with no AT_ID reserves a new order below.
             If (Not IsDBNull(SelectedTicket.Item("AT_ID"))) Then
-                Dim tmp = FMTicketLayer.GetTicketStatus(TMain.ds, SelectedTicket.Item("ID"))
-
-                If tmp <> "Auftrag reserviert" Then
+                If FMTicketLayer.GetTicketStatus(TMain.ds, SelectedTicket.Item("ID")) <> "Auftrag reserviert" Then
                     drA = FMAuftragsverwaltung.GetAuftragFromID(TMain.ds, SelectedTicket.Item("AT_ID"))
                 Else
-                    blAuftrag = True
+                    blReserved = True
                 End If
             End If
 
@@ -862,7 +859,7 @@ Public Class MainViewModel
                     String.Empty))
                 End If
                 Dim dr As DataRow
-                If Not blAuftrag Then
+                If Not blReserved Then
                     dr = FMAuftragsverwaltung.GetNextAuftrag(TMain.ds, rOrt, "Tickettyp:" & SelectedTicket.Item("TYPE_UID").ToString & ";TicketID:" & SelectedTicket.Item("ID"), DRARALIOSecurityProvider.CurrentUser.ID)
 
 
@@ -1100,9 +1097,7 @@ Public Class MainViewModel
                     ' opens view-only (CanEdit False). Any other order opens for editing.
                     If Not blPrepared AndAlso Not IsDBNull(SelectedTicket.Item("AT_ID")) Then
 
-                        Dim tmp = FMTicketLayer.GetTicketStatus(TMain.ds, Me.SelectedTicket.Item("ID"))
-
-                        If tmp <> "Auftrag reserviert" Then
+                        If FMTicketLayer.GetTicketStatus(TMain.ds, Me.SelectedTicket.Item("ID")) <> "Auftrag reserviert" Then
                             If Not FMAuftragsverwaltung.IsClosedState(TMain.ds, FMAuftragsverwaltung.GetAuftragFromID(TMain.ds, SelectedTicket.Item("AT_ID"))("StatusNum")) Then
                                 If (TypeOf (param) Is System.Windows.Controls.Button) Then CType(param, System.Windows.Controls.Button).Content = "Auftrag bearbeiten"
                                 If m_AuftragEditVM IsNot Nothing Then m_AuftragEditVM.CanEdit = True : m_AuftragEditVM.CanAdminEdit = True
@@ -1335,8 +1330,7 @@ Public Class MainViewModel
     Private Sub m_AuftragEditVM_Closed() Handles m_AuftragEditVM.Closed
         Dim blReserved As Boolean = True
         If Not IsDBNull(m_CurrentTicket.Item("AT_ID")) Then
-            Dim tmp = FMTicketLayer.GetTicketStatus(TMain.ds, Me.m_CurrentTicket.Item("ID"))
-            If Not tmp = "Auftrag reserviert" Then blReserved = False
+            If Not FMTicketLayer.GetTicketStatus(TMain.ds, Me.m_CurrentTicket.Item("ID")) = "Auftrag reserviert" Then blReserved = False
         End If
 
         If blReserved Then
@@ -1374,8 +1368,7 @@ Public Class MainViewModel
     ''' </summary>
     Private Sub m_AuftragEditVM_SavingError(ID As Integer) Handles m_AuftragEditVM.SavingError
         If Not IsDBNull(m_CurrentTicket.Item("AT_ID")) Then
-            Dim tmp = FMTicketLayer.GetTicketStatus(TMain.ds, Me.m_CurrentTicket.Item("ID"))
-            If Not tmp = "Auftrag reserviert" Then Exit Sub
+            If Not FMTicketLayer.GetTicketStatus(TMain.ds, Me.m_CurrentTicket.Item("ID")) = "Auftrag reserviert" Then Exit Sub
         End If
 
         m_CurrentTicket.Item("Status") = "Bearbeitet"
