@@ -11,18 +11,18 @@ Public Class XElementConverter
         Try
             ' Any failure, including a missing element, unparsable XML or a null value, ends
             ' in the catch and shows an empty text.
-            Dim xe As String = XElement.Parse(value.ToString).Element(CStr(parameter)).Value
+            Dim elementValue As String = XElement.Parse(value.ToString).Element(CStr(parameter)).Value
             Select Case CStr(parameter)
                 Case "LiegID"
-                    Return FMLiegenschaftsLayer.GetLiegDaten(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), xe, False, False)
+                    Return FMLiegenschaftsLayer.GetLiegDaten(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), elementValue, False, False)
                 Case "ObjID"
-                    Return FMObjektLayer.GetObjektDaten(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), xe, False)
+                    Return FMObjektLayer.GetObjektDaten(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), elementValue, False)
                 Case "raum"
                     ' Shows the door number, else the room book number, else the RKV_ID
                     ' itself; doubling single quotes keeps the id inside the SQL literal.
-                    Return XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource).GetValue("SELECT case when TUERSNR<>'' then TUERSNR else case when RAUMBUCHNUMMER<>'' then RAUMBUCHNUMMER else RKV_ID end end FROM QRR_RAUM WHERE RKV_ID='" & xe.Replace("'", "''") & "'")
+                    Return XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource).GetValue("SELECT case when TUERSNR<>'' then TUERSNR else case when RAUMBUCHNUMMER<>'' then RAUMBUCHNUMMER else RKV_ID end end FROM QRR_RAUM WHERE RKV_ID='" & elementValue.Replace("'", "''") & "'")
                 Case "oekurz"
-                    Dim dr As DataRow = FMCommon.GetDSTbyShortName(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), xe)
+                    Dim dr As DataRow = FMCommon.GetDSTbyShortName(XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource), elementValue)
                     ' With no matching department, the short name itself is shown.
                     If dr IsNot Nothing Then
                         Return dr("AbtNameLang").ToString
@@ -31,10 +31,10 @@ Public Class XElementConverter
                     ' Only a Uri target gets a mailto link; other targets fall through to the
                     ' raw address.
                     If targetType Is GetType(Uri) Then
-                        Return New Uri($"mailto:{xe}")
+                        Return New Uri($"mailto:{elementValue}")
                     End If
             End Select
-            Return xe
+            Return elementValue
         Catch ex As Exception
 
         End Try
