@@ -48,7 +48,7 @@ Public Class TMain
         Me.ResumeLayout(True)
     End Sub
     Private Sub TicketMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        ' An exception in any step skips the steps after it and is only logged, so later code must
+        ' An exception in any step skips the steps after it and is only reported, so later code must
         ' allow a missing view.
         Try
             ds = TORTERIO.XMLStructure.XMLProject.ActiveProject.GetDataSource(My.Settings.DataSource)

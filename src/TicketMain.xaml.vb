@@ -24,7 +24,7 @@ Partial Public Class TicketMainView
         items.Add("Urgenz")
         items.Add("nicht zuständig")
 
-        DirectCast(Status, TORTERIO.Wpf.Controls.DataGridComboBoxColumn).ItemsSource = items
+        Status.ItemsSource = items
         If System.ComponentModel.DesignerProperties.GetIsInDesignMode(Me) Then
         Else
             Me.LoadView(0)
